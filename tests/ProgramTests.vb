@@ -4,7 +4,8 @@ Imports Xunit
 
 ''' <summary>
 ''' Each test starts a built Felica.exe the way its user does, through stubs/run, in a folder of
-''' its own with its Felica.ini and the reader's settings, then reads [RETURN] Ret of that file.
+''' its own with its Felica.ini and the reader's settings; it must end with exit code 0. Then the
+''' test reads [RETURN] Ret of that Felica.ini.
 ''' </summary>
 Public Class ProgramTests
     Private Const Card As String = "01020AFF00000005"
@@ -26,6 +27,7 @@ Public Class ProgramTests
         Using started As Process = Process.Start(start)
             If xdotool IsNot Nothing Then Process.Start("xdotool", xdotool).WaitForExit(60000)
             Assert.True(started.WaitForExit(60000))
+            Assert.Equal(0, started.ExitCode)
         End Using
         Return File.ReadAllLines(Path.Combine(folder, "Felica.ini")).Last(Function(line) line.StartsWith("Ret=")).Substring(4)
     End Function
