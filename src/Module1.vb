@@ -104,9 +104,9 @@ Module Module1
             ' default, takes the URL branch.
             If sFelicaMode = "IdmGet" Then
                 lngError_code = "0"
-                ' Each byte is written in decimal with no padding or separator, so the result is 8
-                ' to 24 digits. For example, bytes 1,2,10,255,0,0,0,5 give "12102550005".
-                lngSuccess_code = CStr(bytCardIdm(0)) & CStr(bytCardIdm(1)) & CStr(bytCardIdm(2)) & CStr(bytCardIdm(3)) & CStr(bytCardIdm(4)) & CStr(bytCardIdm(5)) & CStr(bytCardIdm(6)) & CStr(bytCardIdm(7))
+                ' Each byte is written as three decimal digits with no separator, so the result is
+                ' 24 digits. For example, bytes 1,2,10,255,0,0,0,5 give "001002010255000000000005".
+                lngSuccess_code = Format(bytCardIdm(0), "000") & Format(bytCardIdm(1), "000") & Format(bytCardIdm(2), "000") & Format(bytCardIdm(3), "000") & Format(bytCardIdm(4), "000") & Format(bytCardIdm(5), "000") & Format(bytCardIdm(6), "000") & Format(bytCardIdm(7), "000")
             Else
                 'URL出力
                 lngCardCommandPacketLength = Len(sFelicaURL)
@@ -116,7 +116,8 @@ Module Module1
                 bytInputCardCommandPacketData(0) = &H1S
                 bytInputCardCommandPacketData(1) = &H2S
                 ' These Byte assignments and the CType in the RWPush call throw OverflowException
-                ' above 255, so the URL can be at most 247 characters (6 + 247 + 2 = 255).
+                ' above 255, so the URL can be at most 247 characters (6 + 247 + 2 = 255). The
+                ' Catch below reports a longer URL as a send failure.
                 bytInputCardCommandPacketData(2) = lngCardCommandPacketLength + 2
                 bytInputCardCommandPacketData(3) = &H0S
                 bytInputCardCommandPacketData(4) = lngCardCommandPacketLength
@@ -166,6 +167,15 @@ Module Module1
                 lngSuccess_code = "Felicaへ送信しました。"
                 PrintLogMessage("Felica正常終了")
             End If
+            ' Both modes succeed here, so the reader is closed and the library disposed as
+            ' ErrorRoutine does on a failure.
+            Call FeliCaDllWrapperBasic.CloseReaderWriter()
+            Call FeliCaDllWrapperBasic.DisposeLibrary()
+        Catch ex As OverflowException
+            PrintLogMessage("Felicaへの送信に失敗。")
+            ErrorRoutine()
+            lngError_code = "4"
+            lngSuccess_code = "Felicaへの送信に失敗。"
         Finally
             ' If an exception escapes before the codes are set, both are Nothing and the value
             ' written is just ":".

@@ -155,17 +155,17 @@ Public Class fm_felica
                 End If
                 If sFelicaMode = "IdmGet" Then
                     sRetCode = "0"
-                    ' This joins the eight IDm bytes as unpadded decimals. Example: 1, 2, 10 gives
-                    ' "1210", so the string length varies.
-                    sRetComment = CStr(pCardIdDm(0)) & CStr(pCardIdDm(1)) & CStr(pCardIdDm(2)) & CStr(pCardIdDm(3)) & CStr(pCardIdDm(4)) & CStr(pCardIdDm(5)) & CStr(pCardIdDm(6)) & CStr(pCardIdDm(7))
+                    ' This joins the eight IDm bytes as three decimal digits each. Example: 1, 2, 10
+                    ' gives "001002010", so the string is always 24 digits.
+                    sRetComment = Format(pCardIdDm(0), "000") & Format(pCardIdDm(1), "000") & Format(pCardIdDm(2), "000") & Format(pCardIdDm(3), "000") & Format(pCardIdDm(4), "000") & Format(pCardIdDm(5), "000") & Format(pCardIdDm(6), "000") & Format(pCardIdDm(7), "000")
                     Exit Sub
                 End If
                 lngCount = sFelicaURL.Length
                 lngLen = 6 + lngCount
                 ' The layout is six header bytes, one byte per URL character, then two checksum
                 ' bytes. Example: a 10-character URL gives 18 bytes, with byte 2 = 12, byte 4 =
-                ' 10, and a checksum over bytes 0 to 15. A URL longer than 253 characters makes
-                ' CByte throw.
+                ' 10, and a checksum over bytes 0 to 15. A URL longer than 247 characters makes
+                ' the Byte conversions throw, which the Catch below reports as a send failure.
                 ReDim pMessage(lngCount + 8 - 1)
                 pMessage(0) = &H1
                 pMessage(1) = &H2
@@ -223,11 +223,23 @@ Public Class fm_felica
                 Call PrintLogMessage(s2, s1)
                 Exit Sub
 
+            Catch ex As OverflowException
+                s2 = "Felicaへの送信に失敗。"
+                s1 = ""
+                Call PrintLogMessage(s2, s1)
+                Call ErrorRoutine()
+                sRetCode = CStr(4)
+                sRetComment = "Felicaへの送信に失敗。"
             Finally
                 s1 = "RETURN"
                 s2 = "Ret"
                 sSum = (sRetCode & ":" & sRetComment)
                 Call WritePrivateProfileString(s1, s2, sSum, sPath)
+                ' A success leaves the reader open, so it is closed here.
+                If sRetCode = "0" Then
+                    Call FeliCaDllWrapperBasic.CloseReaderWriter()
+                    Call FeliCaDllWrapperBasic.DisposeLibrary()
+                End If
                 HandleContainer.FreeHandle()
                 Call FreeConsole_wait()
                 End
@@ -258,7 +270,7 @@ Public Class fm_felica
                 If sFelicaMode = "IdmGet" Then
                     '返信あり
                     sRetCode = "0"
-                    sRetComment = CStr(pCardIdDm(0)) & CStr(pCardIdDm(1)) & CStr(pCardIdDm(2)) & CStr(pCardIdDm(3)) & CStr(pCardIdDm(4)) & CStr(pCardIdDm(5)) & CStr(pCardIdDm(6)) & CStr(pCardIdDm(7))
+                    sRetComment = Format(pCardIdDm(0), "000") & Format(pCardIdDm(1), "000") & Format(pCardIdDm(2), "000") & Format(pCardIdDm(3), "000") & Format(pCardIdDm(4), "000") & Format(pCardIdDm(5), "000") & Format(pCardIdDm(6), "000") & Format(pCardIdDm(7), "000")
                     Exit Sub
                 End If
                 lngCount = sFelicaURL.Length
@@ -310,15 +322,24 @@ Public Class fm_felica
                 sMsg = "Felica正常終了"
                 sHex = ""
                 Call PrintLogMessage(sMsg, sHex)
+            Catch ex As OverflowException
+                sMsg = "Felicaへの送信に失敗。"
+                sHex = ""
+                Call PrintLogMessage(sMsg, sHex)
+                sRetCode = CStr(4)
+                sRetComment = "Felicaへの送信に失敗。"
             Finally
                 sMsg = "RETURN"
                 sHex = "Ret"
                 sWrkData = (sRetCode & ":" & sRetComment)
                 Call WritePrivateProfileString(sMsg, sHex, sWrkData, sPath)
+                ' Each tick pins new buffers, so this tick's are freed here.
+                HandleContainer.FreeHandle()
                 ' In the retry branch only success ends the program. Failures are written and then
                 ' overwritten by later ticks, so the file holds the latest outcome.
                 If sRetCode = "0" Then
-                    HandleContainer.FreeHandle()
+                    Call FeliCaDllWrapperBasic.CloseReaderWriter()
+                    Call FeliCaDllWrapperBasic.DisposeLibrary()
                     Call FreeConsole_wait()
                     End
                 End If

@@ -9,7 +9,7 @@ Imports Xunit
 ''' </summary>
 Public Class ProgramTests
     Private Const Card As String = "01020AFF00000005"
-    Private Const CardDecimals As String = "0:12102550005"
+    Private Const CardDecimals As String = "0:001002010255000000000005"
     Private ReadOnly folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
 
     ''' <summary>
