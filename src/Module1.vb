@@ -27,13 +27,13 @@ Module Module1
     ''' </summary>
     Public Sub Main()
         Dim strFileName As String = GetAppPath() & "\Felica.ini"
-        Dim lngError_code As String
-        Dim lngSuccess_code As String
+        Dim strRetCode As String
+        Dim strRetComment As String
 
         Try
             Dim bytReturnValue As Byte
             Dim bytCardNumberOfCards As Byte
-            Dim bytSoftwareKeyHolder() As Byte
+            Dim bytSystemCode() As Byte
             Dim bytCardIdm() As Byte
             Dim bytCardPmm() As Byte
             Dim bytSystemCodeHandler As IntPtr
@@ -56,27 +56,27 @@ Module Module1
             If bytReturnValue = NG Then
                 PrintLogMessage("Felica初期化失敗")
                 ErrorRoutine()
-                lngError_code = "1"
-                lngSuccess_code = "Felica初期化失敗"
+                strRetCode = "1"
+                strRetComment = "Felica初期化失敗"
                 Exit Sub
             End If
             bytReturnValue = FeliCaDllWrapperBasic.OpenReaderWriterAuto()
             If bytReturnValue = NG Then
                 PrintLogMessage("Felica端末の起動が確認できません。")
                 ErrorRoutine()
-                lngError_code = "2"
-                lngSuccess_code = "Felica端末の起動が確認できません。"
+                strRetCode = "2"
+                strRetComment = "Felica端末の起動が確認できません。"
                 Exit Sub
             End If
 
-            ReDim bytSoftwareKeyHolder(1)
-            bytSoftwareKeyHolder(0) = &HFFS
-            bytSoftwareKeyHolder(1) = &HFFS
+            ReDim bytSystemCode(1)
+            bytSystemCode(0) = &HFFS
+            bytSystemCode(1) = &HFFS
 
             ' The native side reads and writes these buffers through raw addresses stored in
             ' Integer fields, so they stay pinned until the Finally block calls FreeHandle.
             ' ToInt32 needs each address to fit in 32 bits.
-            HandleContainer.gchSystemCode = GCHandle.Alloc(bytSoftwareKeyHolder, GCHandleType.Pinned)
+            HandleContainer.gchSystemCode = GCHandle.Alloc(bytSystemCode, GCHandleType.Pinned)
             bytSystemCodeHandler = HandleContainer.gchSystemCode.AddrOfPinnedObject
             udtPolling.lngSystemCode = bytSystemCodeHandler.ToInt32
             udtPolling.bytTimeSlot = &H0S
@@ -95,18 +95,18 @@ Module Module1
             If bytReturnValue = NG Then
                 PrintLogMessage("Felicaを認識できません。")
                 ErrorRoutine()
-                lngError_code = "3"
-                lngSuccess_code = "Felicaを認識できません。"
+                strRetCode = "3"
+                strRetComment = "Felicaを認識できません。"
                 Exit Sub
             End If
 
             ' The match is exact, so any other MODE, including a missing key that gives the empty
             ' default, takes the URL branch.
             If sFelicaMode = "IdmGet" Then
-                lngError_code = "0"
+                strRetCode = "0"
                 ' Each byte is written as three decimal digits with no separator, so the result is
                 ' 24 digits. For example, bytes 1,2,10,255,0,0,0,5 give "001002010255000000000005".
-                lngSuccess_code = Format(bytCardIdm(0), "000") & Format(bytCardIdm(1), "000") & Format(bytCardIdm(2), "000") & Format(bytCardIdm(3), "000") & Format(bytCardIdm(4), "000") & Format(bytCardIdm(5), "000") & Format(bytCardIdm(6), "000") & Format(bytCardIdm(7), "000")
+                strRetComment = Format(bytCardIdm(0), "000") & Format(bytCardIdm(1), "000") & Format(bytCardIdm(2), "000") & Format(bytCardIdm(3), "000") & Format(bytCardIdm(4), "000") & Format(bytCardIdm(5), "000") & Format(bytCardIdm(6), "000") & Format(bytCardIdm(7), "000")
             Else
                 'URL出力
                 lngCardCommandPacketLength = Len(sFelicaURL)
@@ -146,25 +146,25 @@ Module Module1
                 If bytReturnValue = NG Then
                     PrintLogMessage("Felicaへの送信に失敗。")
                     ErrorRoutine()
-                    lngError_code = "4"
-                    lngSuccess_code = "Felicaへの送信に失敗。"
+                    strRetCode = "4"
+                    strRetComment = "Felicaへの送信に失敗。"
                     Exit Sub
                 End If
 
                 'CardとReaderWriterとの接続を断ち切る
-                Dim lngFlg As Byte = 0
-                Dim lngStatus As Byte = 0
-                bytReturnValue = FeliCaDllWrapperBasic.RWActivate2(bytCardIdm(0), lngFlg, lngStatus)
+                Dim bytActionFlag As Byte = 0
+                Dim bytStatus As Byte = 0
+                bytReturnValue = FeliCaDllWrapperBasic.RWActivate2(bytCardIdm(0), bytActionFlag, bytStatus)
                 If bytReturnValue = NG Then
                     PrintLogMessage("Can't activate2.")
                     ErrorRoutine()
-                    lngError_code = "5"
-                    lngSuccess_code = "Felicaへの送信に失敗している可能性があります。"
+                    strRetCode = "5"
+                    strRetComment = "Felicaへの送信に失敗している可能性があります。"
                     Exit Sub
                 End If
                 System.Threading.Thread.Sleep(1000)
-                lngError_code = "0"
-                lngSuccess_code = "Felicaへ送信しました。"
+                strRetCode = "0"
+                strRetComment = "Felicaへ送信しました。"
                 PrintLogMessage("Felica正常終了")
             End If
             ' Both modes succeed here, so the reader is closed and the library disposed as
@@ -174,12 +174,12 @@ Module Module1
         Catch ex As OverflowException
             PrintLogMessage("Felicaへの送信に失敗。")
             ErrorRoutine()
-            lngError_code = "4"
-            lngSuccess_code = "Felicaへの送信に失敗。"
+            strRetCode = "4"
+            strRetComment = "Felicaへの送信に失敗。"
         Finally
             ' If an exception escapes before the codes are set, both are Nothing and the value
             ' written is just ":".
-            WritePrivateProfileString("RETURN", "Ret", lngError_code & ":" & lngSuccess_code, strFileName)
+            WritePrivateProfileString("RETURN", "Ret", strRetCode & ":" & strRetComment, strFileName)
             HandleContainer.FreeHandle()
             FreeConsole_wait()
         End Try
@@ -193,12 +193,8 @@ Module Module1
         Dim lngFelicaErrorType As Integer
         Dim lngReadWriterErrorType As Integer
         Call FeliCaDllWrapperBasic.GetLastErrorTypes(lngFelicaErrorType, lngReadWriterErrorType)
-        Dim felicatype As String = CStr(lngFelicaErrorType)
-        PrintLogMessage("felica error type: ", felicatype)
-        lngFelicaErrorType = CInt(felicatype)
-        Dim writertype As String = CStr(lngReadWriterErrorType)
-        PrintLogMessage("rw error type: ", writertype)
-        lngReadWriterErrorType = CInt(writertype)
+        PrintLogMessage("felica error type: ", CStr(lngFelicaErrorType))
+        PrintLogMessage("rw error type: ", CStr(lngReadWriterErrorType))
         Call FeliCaDllWrapperBasic.CloseReaderWriter()
         Call FeliCaDllWrapperBasic.DisposeLibrary()
     End Sub
