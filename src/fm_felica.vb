@@ -26,8 +26,6 @@ Public Class fm_felica
         Dim sRetComment As String
         Dim sPath As String
         Dim lngRetCode As Long
-        Dim sMsg As String
-        Dim s1 As String
 
         Try
             Call init()
@@ -56,22 +54,18 @@ Public Class fm_felica
             sPath = (GetAppPath() & "\Felica.ini")
             '初期化
             lngRetCode = FeliCaDllWrapperBasic.InitializeLibrary
-            If lngRetCode = 0 Then
-                sMsg = "Felica初期化失敗"
-                s1 = ""
-                Call PrintLogMessage(sMsg, s1)
+            If lngRetCode = NG Then
+                Call PrintLogMessage("Felica初期化失敗")
                 Call ErrorRoutine()
-                sRetCode = CStr(1)
+                sRetCode = "1"
                 sRetComment = "Felica初期化失敗"
             End If
             'オープン
             lngRetCode = FeliCaDllWrapperBasic.OpenReaderWriterAuto()
-            If lngRetCode = 0 Then
-                s1 = "Felica端末の起動が確認できません。"
-                sMsg = ""
-                Call PrintLogMessage(s1, sMsg)
+            If lngRetCode = NG Then
+                Call PrintLogMessage("Felica端末の起動が確認できません。")
                 Call ErrorRoutine()
-                sRetCode = CStr(2)
+                sRetCode = "2"
                 sRetComment = "Felica端末の起動が確認できません。"
                 Exit Sub
             End If
@@ -85,9 +79,7 @@ Public Class fm_felica
             ' Init failure alone still reaches this point after the open attempt and ends with
             ' code 1. If the open also fails, code 2 replaces it.
             If sRetCode = "1" Or sRetCode = "2" Then
-                s1 = "RETURN"
-                sMsg = "Ret"
-                Call WritePrivateProfileString(s1, sMsg, (sRetCode & ":" & sRetComment), sPath)
+                Call WritePrivateProfileString("RETURN", "Ret", sRetCode & ":" & sRetComment, sPath)
                 HandleContainer.FreeHandle()
                 Call FreeConsole_wait()
                 End
@@ -100,7 +92,7 @@ Public Class fm_felica
         Dim sRetCode As String
         Dim sRetComment As String
         Dim pSystemCode() As Byte
-        Dim pCardIdDm() As Byte
+        Dim pCardIdm() As Byte
         Dim pCardPmm() As Byte
         Dim bytRes As Byte
         Dim bytCardLen As Byte
@@ -112,18 +104,13 @@ Public Class fm_felica
         Dim ucPolling As StructurePolling
         Dim pMessage() As Byte
         Dim sHex As String
-        Dim sMsg As String
-        Dim bytBlkN As Byte
+        Dim bytActionFlag As Byte
         Dim sWrkData As String
 
         ' The final attempt writes its result and always ends the program. With lPollingTime 0 the
         ' first tick is final. A negative value never matches, so polling runs until success or
         ' cancel.
         If Me.ltimcnt = CLng(lPollingTime) Then
-            Dim s1 As String
-            Dim s2 As String
-            Dim sSum As String
-
             Try
                 ReDim pSystemCode(1)
                 ' &HFFFF is the wildcard system code, so any card answers the poll.
@@ -136,20 +123,18 @@ Public Class fm_felica
                 ' throws.
                 ucPolling.lngSystemCode = HandleContainer.gchSystemCode.AddrOfPinnedObject.ToInt32
                 ucPolling.bytTimeSlot = CByte(&H0)
-                ReDim pCardIdDm(7)
+                ReDim pCardIdm(7)
                 ReDim pCardPmm(7)
-                HandleContainer.gchCardIdm = GCHandle.Alloc(pCardIdDm, GCHandleType.Pinned)
+                HandleContainer.gchCardIdm = GCHandle.Alloc(pCardIdm, GCHandleType.Pinned)
                 ucCardInfo.lngCardIdm = HandleContainer.gchCardIdm.AddrOfPinnedObject.ToInt32
                 HandleContainer.gchCardPmm = GCHandle.Alloc(pCardPmm, GCHandleType.Pinned)
                 ucCardInfo.lngCardPmm = HandleContainer.gchCardPmm.AddrOfPinnedObject.ToInt32
                 'ポーリング
                 lngRetCode = FeliCaDllWrapperBasic.PollingAndGetCardInformation(ucPolling, bytCardLen, ucCardInfo)
-                If lngRetCode = 0 Then
-                    s2 = "Felicaを認識できません。"
-                    s1 = ""
-                    Call PrintLogMessage(s2, s1)
+                If lngRetCode = NG Then
+                    Call PrintLogMessage("Felicaを認識できません。")
                     Call ErrorRoutine()
-                    sRetCode = CStr(3)
+                    sRetCode = "3"
                     sRetComment = "Felicaを認識できません。"
                     Exit Sub
                 End If
@@ -157,7 +142,7 @@ Public Class fm_felica
                     sRetCode = "0"
                     ' This joins the eight IDm bytes as three decimal digits each. Example: 1, 2, 10
                     ' gives "001002010", so the string is always 24 digits.
-                    sRetComment = Format(pCardIdDm(0), "000") & Format(pCardIdDm(1), "000") & Format(pCardIdDm(2), "000") & Format(pCardIdDm(3), "000") & Format(pCardIdDm(4), "000") & Format(pCardIdDm(5), "000") & Format(pCardIdDm(6), "000") & Format(pCardIdDm(7), "000")
+                    sRetComment = Format(pCardIdm(0), "000") & Format(pCardIdm(1), "000") & Format(pCardIdm(2), "000") & Format(pCardIdm(3), "000") & Format(pCardIdm(4), "000") & Format(pCardIdm(5), "000") & Format(pCardIdm(6), "000") & Format(pCardIdm(7), "000")
                     Exit Sub
                 End If
                 lngCount = sFelicaURL.Length
@@ -192,49 +177,38 @@ Public Class fm_felica
 
                 ' The send length lngIdx + 2 equals the array size, because lngIdx stops right
                 ' after the URL.
-                bytRes = FeliCaDllWrapperBasic.RWPush(pCardIdDm(0), lngIdx + 2, pMessage(0))
-                If bytRes = 0 Then
-                    s2 = "Felicaへの送信に失敗。"
-                    s1 = ""
-                    Call PrintLogMessage(s2, s1)
+                bytRes = FeliCaDllWrapperBasic.RWPush(pCardIdm(0), lngIdx + 2, pMessage(0))
+                If bytRes = NG Then
+                    Call PrintLogMessage("Felicaへの送信に失敗。")
                     Call ErrorRoutine()
-                    sRetCode = CStr(4)
+                    sRetCode = "4"
                     sRetComment = "Felicaへの送信に失敗。"
                     Exit Sub
                 End If
 
-                bytBlkN = 0
+                bytActionFlag = 0
                 bytCardLen = 0
-                bytRes = FeliCaDllWrapperBasic.RWActivate2(pCardIdDm(0), bytBlkN, bytCardLen)
-                If bytRes = 0 Then
-                    s2 = "Can't activate2."
-                    s1 = ""
-                    Call PrintLogMessage(s2, s1)
+                bytRes = FeliCaDllWrapperBasic.RWActivate2(pCardIdm(0), bytActionFlag, bytCardLen)
+                If bytRes = NG Then
+                    Call PrintLogMessage("Can't activate2.")
                     Call ErrorRoutine()
-                    sRetCode = CStr(5)
+                    sRetCode = "5"
                     sRetComment = "Felicaへの送信に失敗している可能性があります。"
                     Exit Sub
                 End If
                 Call System.Threading.Thread.Sleep(1000)
                 sRetCode = "0"
                 sRetComment = "Felicaへ送信しました。"
-                s2 = "Felica正常終了"
-                s1 = ""
-                Call PrintLogMessage(s2, s1)
+                Call PrintLogMessage("Felica正常終了")
                 Exit Sub
 
             Catch ex As OverflowException
-                s2 = "Felicaへの送信に失敗。"
-                s1 = ""
-                Call PrintLogMessage(s2, s1)
+                Call PrintLogMessage("Felicaへの送信に失敗。")
                 Call ErrorRoutine()
-                sRetCode = CStr(4)
+                sRetCode = "4"
                 sRetComment = "Felicaへの送信に失敗。"
             Finally
-                s1 = "RETURN"
-                s2 = "Ret"
-                sSum = (sRetCode & ":" & sRetComment)
-                Call WritePrivateProfileString(s1, s2, sSum, sPath)
+                Call WritePrivateProfileString("RETURN", "Ret", sRetCode & ":" & sRetComment, sPath)
                 ' A success leaves the reader open, so it is closed here.
                 If sRetCode = "0" Then
                     Call FeliCaDllWrapperBasic.CloseReaderWriter()
@@ -252,25 +226,23 @@ Public Class fm_felica
                 HandleContainer.gchSystemCode = GCHandle.Alloc(pSystemCode, GCHandleType.Pinned)
                 ucPolling.lngSystemCode = HandleContainer.gchSystemCode.AddrOfPinnedObject.ToInt32
                 ucPolling.bytTimeSlot = CByte(&H0)
-                ReDim pCardIdDm(7)
+                ReDim pCardIdm(7)
                 ReDim pCardPmm(7)
-                HandleContainer.gchCardIdm = GCHandle.Alloc(pCardIdDm, GCHandleType.Pinned)
+                HandleContainer.gchCardIdm = GCHandle.Alloc(pCardIdm, GCHandleType.Pinned)
                 ucCardInfo.lngCardIdm = HandleContainer.gchCardIdm.AddrOfPinnedObject.ToInt32
                 HandleContainer.gchCardPmm = GCHandle.Alloc(pCardPmm, GCHandleType.Pinned)
                 ucCardInfo.lngCardPmm = HandleContainer.gchCardPmm.AddrOfPinnedObject.ToInt32
                 lngRetCode = FeliCaDllWrapperBasic.PollingAndGetCardInformation(ucPolling, bytRes, ucCardInfo)
-                If lngRetCode = 0 Then
-                    sMsg = "Felicaを認識できません。"
-                    sHex = ""
-                    Call PrintLogMessage(sMsg, sHex)
-                    sRetCode = CStr(3)
+                If lngRetCode = NG Then
+                    Call PrintLogMessage("Felicaを認識できません。")
+                    sRetCode = "3"
                     sRetComment = "Felicaを認識できません。"
                     Exit Sub
                 End If
                 If sFelicaMode = "IdmGet" Then
                     '返信あり
                     sRetCode = "0"
-                    sRetComment = Format(pCardIdDm(0), "000") & Format(pCardIdDm(1), "000") & Format(pCardIdDm(2), "000") & Format(pCardIdDm(3), "000") & Format(pCardIdDm(4), "000") & Format(pCardIdDm(5), "000") & Format(pCardIdDm(6), "000") & Format(pCardIdDm(7), "000")
+                    sRetComment = Format(pCardIdm(0), "000") & Format(pCardIdm(1), "000") & Format(pCardIdm(2), "000") & Format(pCardIdm(3), "000") & Format(pCardIdm(4), "000") & Format(pCardIdm(5), "000") & Format(pCardIdm(6), "000") & Format(pCardIdm(7), "000")
                     Exit Sub
                 End If
                 lngCount = sFelicaURL.Length
@@ -294,24 +266,20 @@ Public Class fm_felica
                 pMessage(lngIdx) = CByte("&H" & VB.Left(VB.Right(sHex, 4), 2))
                 pMessage(lngIdx + 1) = CByte("&H" & VB.Right(sHex, 2))
 
-                bytRes = FeliCaDllWrapperBasic.RWPush(pCardIdDm(0), lngIdx + 2, pMessage(0))
-                If bytRes = 0 Then
-                    sMsg = "Felicaへの送信に失敗。"
-                    sHex = ""
-                    Call PrintLogMessage(sMsg, sHex)
-                    sRetCode = CStr(4)
+                bytRes = FeliCaDllWrapperBasic.RWPush(pCardIdm(0), lngIdx + 2, pMessage(0))
+                If bytRes = NG Then
+                    Call PrintLogMessage("Felicaへの送信に失敗。")
+                    sRetCode = "4"
                     sRetComment = "Felicaへの送信に失敗。"
                     Exit Sub
                 End If
 
-                bytBlkN = 0
+                bytActionFlag = 0
                 bytCardLen = 0
-                bytRes = FeliCaDllWrapperBasic.RWActivate2(pCardIdDm(0), bytBlkN, bytCardLen)
-                If bytRes = 0 Then
-                    sMsg = "Can't activate2."
-                    sHex = ""
-                    Call PrintLogMessage(sMsg, sHex)
-                    sRetCode = CStr(5)
+                bytRes = FeliCaDllWrapperBasic.RWActivate2(pCardIdm(0), bytActionFlag, bytCardLen)
+                If bytRes = NG Then
+                    Call PrintLogMessage("Can't activate2.")
+                    sRetCode = "5"
                     sRetComment = "Felicaへの送信に失敗している可能性があります。"
                     Exit Sub
                 End If
@@ -319,20 +287,13 @@ Public Class fm_felica
                 Call System.Threading.Thread.Sleep(1000)
                 sRetCode = "0"
                 sRetComment = "Felicaへ送信しました。"
-                sMsg = "Felica正常終了"
-                sHex = ""
-                Call PrintLogMessage(sMsg, sHex)
+                Call PrintLogMessage("Felica正常終了")
             Catch ex As OverflowException
-                sMsg = "Felicaへの送信に失敗。"
-                sHex = ""
-                Call PrintLogMessage(sMsg, sHex)
-                sRetCode = CStr(4)
+                Call PrintLogMessage("Felicaへの送信に失敗。")
+                sRetCode = "4"
                 sRetComment = "Felicaへの送信に失敗。"
             Finally
-                sMsg = "RETURN"
-                sHex = "Ret"
-                sWrkData = (sRetCode & ":" & sRetComment)
-                Call WritePrivateProfileString(sMsg, sHex, sWrkData, sPath)
+                Call WritePrivateProfileString("RETURN", "Ret", sRetCode & ":" & sRetComment, sPath)
                 ' Each tick pins new buffers, so this tick's are freed here.
                 HandleContainer.FreeHandle()
                 ' In the retry branch only success ends the program. Failures are written and then
@@ -359,13 +320,9 @@ Public Class fm_felica
         Dim sPath As String = GetAppPath() & "\Felica.ini"
 		Dim sRetCode As String
         Dim sRetComment As String
-        sRetCode = CStr(6)
+        sRetCode = "6"
         sRetComment = "キャンセルされました。"
-        Dim s1 As String
-        Dim s2 As String
-        s1 = "RETURN"
-        s2 = "Ret"
-        Call WritePrivateProfileString(s1, s2, sRetCode & ":" & sRetComment, sPath)
+        Call WritePrivateProfileString("RETURN", "Ret", sRetCode & ":" & sRetComment, sPath)
         End
     End Sub
 
